@@ -237,7 +237,7 @@
 		Me.lblMaxDia.Location = New System.Drawing.Point(199, 20)
 		Me.lblMaxDia.Name = "lblMaxDia"
 		Me.lblMaxDia.RightToLeft = System.Windows.Forms.RightToLeft.No
-		Me.lblMaxDia.Size = New System.Drawing.Size(99, 12)
+		Me.lblMaxDia.Size = New System.Drawing.Size(99, 16)
 		Me.lblMaxDia.TabIndex = 16
 		Me.lblMaxDia.Text = "0.000"
 		'

@@ -527,13 +527,13 @@ Partial Friend Class frmAddCounterBore
 
             ' A positive AngleBeta sets bHasUnderCut, and attached undercuts set
             ' bHasPulloutGroove.
-            tempAngle = EvaluateToDoubleT(oCavityDataNew.AngleBeta)
+            tempAngle = evaluateCircleDia(oCavityDataNew.AngleBeta)
             If tempAngle > 0 Then
                 bHasUnderCut = True
             End If
 
 
-            colUnderCut = oCavityDataNew.GetUndercutsAttachedWithThisCavity
+            colUnderCut = oCavityDataNew.GetAllUnderCutsAttachedToCavity
             If Not colUnderCut Is Nothing Then
                 If colUnderCut.Count > 0 Then
                     bHasPulloutGroove = True
