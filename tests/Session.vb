@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Reflection
-Imports SolidWorks.Interop.sldworks
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
