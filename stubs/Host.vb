@@ -14,7 +14,8 @@ Namespace SolidWorks
             Dim doc As ModelDoc2 = swApp.OpenDoc(args(1))
             Dim addInType As Type = Reflection.Assembly.LoadFrom(args(0)).GetTypes().First(
                 Function(t) t.IsClass AndAlso GetType(Interop.swpublished.SwAddin).IsAssignableFrom(t))
-            swApp.LoadAddIn(CType(Activator.CreateInstance(addInType), Interop.swpublished.SwAddin))
+            Dim addIn As Interop.swpublished.SwAddin = Activator.CreateInstance(addInType)
+            swApp.LoadAddIn(addIn)
 
             Dim steps As New Queue(Of String)(args.Skip(2))
             Dim timer As New Timer With {.Interval = 200}
@@ -32,6 +33,7 @@ Namespace SolidWorks
                 End Sub
             AddHandler swApp.MainWindow.Shown, Sub() timer.Start()
             Application.Run(swApp.MainWindow)
+            addIn.DisconnectFromSW()
         End Sub
 
         Private Shared Sub RunStep(ByVal swApp As SldWorks, ByVal doc As ModelDoc2, ByVal [step] As String)

@@ -71,7 +71,10 @@ Public Class CounterboreTests
         dialog.TextDepth.Text = "0"
         Assert.Equal({"C'bore depth should be greater than 0."}, Session.Run(ok))
         Assert.Same(dialog, part.Dialog())
-        dialog.cmdCancel.PerformClick()
+        ' Escape, as the form sees it first (KeyPreview): KeyDown, then KeyPress.
+        Dim raise As Action(Of String, EventArgs) = Sub(name, args) dialog.GetType().GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dialog, {args})
+        raise("OnKeyDown", New KeyEventArgs(Keys.Escape))
+        raise("OnKeyPress", New KeyPressEventArgs(ChrW(27)))
         Assert.Null(part.Dialog())
         Assert.Equal(before, part.doc.ToXml())
     End Sub

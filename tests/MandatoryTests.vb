@@ -1,0 +1,44 @@
+Imports SolidWorks.Interop.swconst
+Imports VESTReadCavityData900.Extensions.classes
+
+Public Class MandatoryTests
+    Private Shared Function PasteVirtualCavity(ByVal part As Session) As List(Of String)
+        part.SelectFeature("P1")
+        part.Click("Copy Cavity")
+        part.SelectFace("Face3", {0.08, 0.04, 0.0})
+        Return part.Click("Paste Cavity")
+    End Function
+
+    <Fact>
+    Public Sub PastedVirtualCavityGetsItsLibraryGrooveAndUndercuts()
+        Dim part As New Session
+        Assert.Empty(PasteVirtualCavity(part))
+        Dim id As String = part.Value("P1_2", "CavityID")
+        Dim groove As Feature = part.doc.Features.Single(Function(f) f.Name.EndsWith("_ORG"))
+        Dim grooveValues = From key In {"ParentCavityID", "GrooveOuterDia", "GrooveWidth", "GrooveDepth", "GrooveRadius", "DashNumber",
+                "Machine1Operation", "Machine1Tool", "Machine1Dia", "Machine1Depth", "Machine2Operation", "Machine2Tool", "Machine2Dia", "Machine2Depth"} Select groove.Values(key)
+        Assert.Equal({id, "24", "3.2", "2.4", "0.4", "-018", "GROOVE", "GT-24", "24", "2.4", "CHAMFER", "CH-90", "22", "0.5"}, grooveValues)
+        Dim undercuts = From name In {"P1_UC_1", "P1_UC_2"} Select part.Feature(name).Values
+        Assert.Equal({id, id}, undercuts.Select(Function(v) v("ParentCavityID")))
+        Assert.Equal({"0.5|4|18|22|0|A", "0|3|40|16|90|"}, undercuts.Select(Function(v) String.Join("|", v("UnderCutCenterOffset"), v("UnderCutHeight"), v("Depth"), v("UnderCutDiameter"), v("AngleAlpha"), v("OriginPort"))))
+        Assert.Equal(4, undercuts.Select(Function(v) v("CavityID")).Concat({id, part.Value("P1", "CavityID")}).Distinct().Count())
+    End Sub
+
+    <Fact>
+    Public Sub UndercutTakesTheFirstPortWhoseBandHoldsItsDepth()
+        Dim part As New Session
+        Dim cavity As New CavityData(part.swApp, part.Feature("P1"), part.doc, swLengthUnit_e.swMM)
+        ' Port 1: depth 20, diameter 8 (16 to 24); port 2: depth 32, diameter 6 (29 to 35).
+        Dim ports = From depth In {16, 24.00004, 24.1, 29, 35, 36} Select mdlCutOrCopyAndPasteCavity.SelectUCPortNumber(cavity, depth)
+        Assert.Equal(New Short() {1, 1, -1, 2, 2, -1}, ports)
+    End Sub
+
+    <Fact>
+    Public Sub CavityWithNoLibraryEntryGetsNeitherAndNoMessage()
+        Dim part As New Session
+        part.Feature("P1").Values("CavityName") = "X-1"
+        Assert.Empty(PasteVirtualCavity(part))
+        Dim id As String = part.Value("P1_2", "CavityID")
+        Assert.DoesNotContain(part.doc.Features, Function(f) f.Values.ContainsKey("ParentCavityID") AndAlso f.Values("ParentCavityID") = id)
+    End Sub
+End Class
