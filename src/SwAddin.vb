@@ -66,11 +66,12 @@ Public Class SwAddin
         copiedFootPrint = New CCavityStructs
         bCut = cut
         If copiedFeature Is Nothing Then Return
-        Dim cavity As New CavityData(swApp, copiedFeature, doc, LengthUnit())
+        Dim unit As swLengthUnit_e = LengthUnit()
+        Dim cavity As New CavityData(swApp, copiedFeature, doc, unit)
         CopyDataInStructureFromCavity(cavity, copiedStruct)
         If cavity.IsFootPrint Then
             For Each feature As Feature In doc.Features
-                Dim member As New CavityData(swApp, feature, doc, LengthUnit())
+                Dim member As New CavityData(swApp, feature, doc, unit)
                 If feature IsNot copiedFeature And member.FootPrintID = cavity.CavityID Then
                     Dim memberStruct As New CCavityStructure
                     CopyDataInStructureFromCavity(member, memberStruct, True)

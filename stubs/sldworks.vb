@@ -2,7 +2,6 @@
 ' the members that the add-in and its libraries call. It is not SolidWorks and has no geometry: a part
 ' is its faces and its features in order, and a feature holds named text values.
 Imports System.Drawing
-Imports System.IO
 
 Namespace SolidWorks.Interop.sldworks
 
@@ -137,17 +136,8 @@ Namespace SolidWorks.Interop.sldworks
     End Class
 
     Public Class FeatureManager
-        Private ReadOnly doc As ModelDoc2
         Public Property EnableFeatureTree As Boolean = True
         Public Property EnableFeatureTreeWindow As Boolean = True
-
-        Friend Sub New(ByVal doc As ModelDoc2)
-            Me.doc = doc
-        End Sub
-
-        Public Function GetFeatures(ByVal TopLevelOnly As Boolean) As Object
-            Return doc.Features.ToArray()
-        End Function
     End Class
 
     Public Class ModelDocExtension
@@ -179,11 +169,10 @@ Namespace SolidWorks.Interop.sldworks
         Public ReadOnly Property ActiveView As New ModelView
         Public ReadOnly Property SelectionManager As New SelectionMgr
         Public ReadOnly Property Extension As ModelDocExtension
-        Public ReadOnly Property FeatureManager As FeatureManager
+        Public ReadOnly Property FeatureManager As New FeatureManager
 
         Public Sub New()
             Extension = New ModelDocExtension(Me)
-            FeatureManager = New FeatureManager(Me)
         End Sub
 
         Public Sub ClearUndoList()
