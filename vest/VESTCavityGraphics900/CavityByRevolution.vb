@@ -25,21 +25,24 @@ Namespace VESTCavityGraphics900
 
         ' The cavity's feature, named name, and a feature for each member of its footprint.
         Friend Shared Function MakeCavity(ByVal doc As ModelDoc2, ByVal face As Face2, ByVal point As MathPoint, ByVal cavityStruct As CCavityStructure, ByVal name As String, ByVal members As IEnumerable(Of CCavityStructure)) As Feature
-            Dim feature As Feature = doc.InsertFeature(name)
-            For Each pair As KeyValuePair(Of String, String) In cavityStruct.Values
-                feature.Values(pair.Key) = pair.Value
-            Next
+            Dim feature As Feature = InsertFeature(doc, name, cavityStruct.Values)
             Dim xyz() As Double = point.ArrayData
             feature.Values("FaceName") = face.Name
             feature.Values("LocationX") = CStr(xyz(0))
             feature.Values("LocationY") = CStr(xyz(1))
             feature.Values("LocationZ") = CStr(xyz(2))
             For Each member As CCavityStructure In If(members, New CCavityStructure() {})
-                Dim memberFeature As Feature = doc.InsertFeature(member.ComponentID)
-                For Each pair As KeyValuePair(Of String, String) In member.Values
-                    memberFeature.Values(pair.Key) = pair.Value
-                Next
+                Dim memberFeature As Feature = InsertFeature(doc, member.ComponentID, member.Values)
                 memberFeature.Values("FootPrintID") = cavityStruct.CavityID
+            Next
+            Return feature
+        End Function
+
+        ' A new feature at the end of the part, holding a copy of the values.
+        Friend Shared Function InsertFeature(ByVal doc As ModelDoc2, ByVal name As String, ByVal values As Dictionary(Of String, String)) As Feature
+            Dim feature As Feature = doc.InsertFeature(name)
+            For Each pair As KeyValuePair(Of String, String) In values
+                feature.Values(pair.Key) = pair.Value
             Next
             Return feature
         End Function
@@ -47,10 +50,7 @@ Namespace VESTCavityGraphics900
         ' Makes the slots again, attached to newFeature: under their own IDs (Free9), or under new ones.
         Public Sub CopySlots(ByVal prevCavities As Collection, ByVal newFeature As Feature, ByVal slots As Collection, ByVal bKeepIDs As Boolean)
             For Each slot As CSlot In slots
-                Dim copy As Feature = doc.InsertFeature(If(bKeepIDs, slot.Name, UniqueName(slot.Name)))
-                For Each pair As KeyValuePair(Of String, String) In slot.Values
-                    copy.Values(pair.Key) = pair.Value
-                Next
+                Dim copy As Feature = InsertFeature(doc, If(bKeepIDs, slot.Name, UniqueName(slot.Name)), slot.Values)
                 copy.Values("ParentCavityID") = newFeature.Values("CavityID")
                 copy.Values("CavityID") = If(bKeepIDs, slot.Free9, GetGUID())
             Next

@@ -50,11 +50,7 @@ Namespace VESTVirtualFeature900
         End Sub
 
         Public Function CreateUC(ByVal bSelectAfter As Boolean) As Feature
-            Dim feature As Feature = doc.InsertFeature(name)
-            For Each pair As KeyValuePair(Of String, String) In values
-                feature.Values(pair.Key) = pair.Value
-            Next
-            Return feature
+            Return CavityByRevolution.InsertFeature(doc, name, values)
         End Function
     End Class
 
