@@ -17,8 +17,6 @@ Public Class SwAddin
     Private swApp As SldWorks
     ' What Copy Cavity or Cut Cavity keeps for Paste Cavity.
     Private copiedFeature As Feature
-    Private copiedStruct As CCavityStructure
-    Private copiedFootPrint As CCavityStructs
     Private bCut As Boolean
 
     Public Function ConnectToSW(ByVal ThisSW As Object, ByVal Cookie As Integer) As Boolean Implements SolidWorks.Interop.swpublished.SwAddin.ConnectToSW
@@ -58,15 +56,15 @@ Public Class SwAddin
         KeepSelectedCavity(True)
     End Sub
 
-    ' Keeps the selected feature, its structure under a new CavityID and the members of its footprint.
+    ' Keeps the selected feature; each Paste Cavity reads it again.
     Private Sub KeepSelectedCavity(ByVal cut As Boolean)
-        Dim doc As ModelDoc2 = swApp.ActiveDoc
         copiedFeature = TryCast(Selected(), Feature)
-        copiedStruct = New CCavityStructure
-        copiedFootPrint = New CCavityStructs
         bCut = cut
+    End Sub
+
+    ' Fills the kept cavity's structure under a new CavityID, and the structures of its footprint's members.
+    Private Sub CopyKeptCavity(ByVal doc As ModelDoc2, ByVal unit As swLengthUnit_e, ByVal copiedStruct As CCavityStructure, ByVal copiedFootPrint As CCavityStructs)
         If copiedFeature Is Nothing Then Return
-        Dim unit As swLengthUnit_e = LengthUnit()
         Dim cavity As New CavityData(swApp, copiedFeature, doc, unit)
         CopyDataInStructureFromCavity(cavity, copiedStruct)
         If cavity.IsFootPrint Then
@@ -86,6 +84,8 @@ Public Class SwAddin
         Dim doc As ModelDoc2 = swApp.ActiveDoc
         Dim pick As Object = doc.SelectionManager.GetSelectionPoint2(1, -1)
         Dim point As MathPoint = If(pick Is Nothing, Nothing, swApp.GetMathUtility().CreatePoint(pick))
+        Dim copiedStruct As New CCavityStructure, copiedFootPrint As New CCavityStructs
+        CopyKeptCavity(doc, LengthUnit(), copiedStruct, copiedFootPrint)
         CopyCavity(swApp, doc, copiedFeature, point, TryCast(Selected(), Face2), LengthUnit(), "", bCut, copiedStruct, copiedFootPrint, True)
         ' A pasted virtual cavity gets what its library entry makes mandatory.
         If IsVirtualCavity AndAlso New LayoutVariables().GetCavityDataWithGUID(swApp, doc, copiedStruct.CavityID) IsNot Nothing Then

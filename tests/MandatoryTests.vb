@@ -10,18 +10,23 @@ Public Class MandatoryTests
     End Function
 
     <Fact>
-    Public Sub PastedVirtualCavityGetsItsLibraryGrooveAndUndercuts()
+    Public Sub EachPastedVirtualCavityGetsItsOwnLibraryGrooveAndUndercuts()
         Dim part As New Session
         Assert.Empty(PasteVirtualCavity(part))
-        Dim id As String = part.Value("P1_2", "CavityID")
-        Dim groove As Feature = part.doc.Features.Single(Function(f) f.Name.EndsWith("_ORG"))
-        Dim grooveValues = From key In {"ParentCavityID", "GrooveOuterDia", "GrooveWidth", "GrooveDepth", "GrooveRadius", "DashNumber",
-                "Machine1Operation", "Machine1Tool", "Machine1Dia", "Machine1Depth", "Machine2Operation", "Machine2Tool", "Machine2Dia", "Machine2Depth"} Select groove.Values(key)
-        Assert.Equal({id, "24", "3.2", "2.4", "0.4", "-018", "GROOVE", "GT-24", "24", "2.4", "CHAMFER", "CH-90", "22", "0.5"}, grooveValues)
-        Dim undercuts = From name In {"P1_UC_1", "P1_UC_2"} Select part.Feature(name).Values
-        Assert.Equal({id, id}, undercuts.Select(Function(v) v("ParentCavityID")))
-        Assert.Equal({"0.5|4|18|22|0|A", "0|3|40|16|90|"}, undercuts.Select(Function(v) String.Join("|", v("UnderCutCenterOffset"), v("UnderCutHeight"), v("Depth"), v("UnderCutDiameter"), v("AngleAlpha"), v("OriginPort"))))
-        Assert.Equal(4, undercuts.Select(Function(v) v("CavityID")).Concat({id, part.Value("P1", "CavityID")}).Distinct().Count())
+        part.SelectFace("Face1", {0.01, 0.04, 0.0})
+        Assert.Empty(part.Click("Paste Cavity"))
+        Dim ids As String() = {part.Value("P1_2", "CavityID"), part.Value("P1_3", "CavityID")}
+        Assert.NotEqual(ids(0), ids(1))
+        For Each id As String In ids
+            Dim attached = part.doc.Features.Where(Function(f) f.Values.ContainsKey("ParentCavityID") AndAlso f.Values("ParentCavityID") = id).ToList()
+            Assert.Equal({"P1_ORG", "P1_UC_1", "P1_UC_2"}, attached.Select(Function(f) f.Name))
+            Dim grooveValues = From key In {"GrooveOuterDia", "GrooveWidth", "GrooveDepth", "GrooveRadius", "DashNumber",
+                    "Machine1Operation", "Machine1Tool", "Machine1Dia", "Machine1Depth", "Machine2Operation", "Machine2Tool", "Machine2Dia", "Machine2Depth"} Select attached(0).Values(key)
+            Assert.Equal({"24", "3.2", "2.4", "0.4", "-018", "GROOVE", "GT-24", "24", "2.4", "CHAMFER", "CH-90", "22", "0.5"}, grooveValues)
+            Dim undercuts = From feature In attached.Skip(1) Select feature.Values
+            Assert.Equal({"0.5|4|18|22|0|A", "0|3|40|16|90|"}, undercuts.Select(Function(v) String.Join("|", v("UnderCutCenterOffset"), v("UnderCutHeight"), v("Depth"), v("UnderCutDiameter"), v("AngleAlpha"), v("OriginPort"))))
+        Next
+        Assert.Equal(9, part.doc.Features.Where(Function(f) f.Name.StartsWith("P1")).Select(Function(f) f.Values("CavityID")).Distinct().Count())
     End Sub
 
     <Fact>
