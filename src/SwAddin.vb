@@ -84,9 +84,10 @@ Public Class SwAddin
         Dim doc As ModelDoc2 = swApp.ActiveDoc
         Dim pick As Object = doc.SelectionManager.GetSelectionPoint2(1, -1)
         Dim point As MathPoint = If(pick Is Nothing, Nothing, swApp.GetMathUtility().CreatePoint(pick))
+        Dim unit As swLengthUnit_e = LengthUnit()
         Dim copiedStruct As New CCavityStructure, copiedFootPrint As New CCavityStructs
-        CopyKeptCavity(doc, LengthUnit(), copiedStruct, copiedFootPrint)
-        CopyCavity(swApp, doc, copiedFeature, point, TryCast(Selected(), Face2), LengthUnit(), "", bCut, copiedStruct, copiedFootPrint, True)
+        CopyKeptCavity(doc, unit, copiedStruct, copiedFootPrint)
+        CopyCavity(swApp, doc, copiedFeature, point, TryCast(Selected(), Face2), unit, "", bCut, copiedStruct, copiedFootPrint, True)
         ' A pasted virtual cavity gets what its library entry makes mandatory.
         If IsVirtualCavity AndAlso New LayoutVariables().GetCavityDataWithGUID(swApp, doc, copiedStruct.CavityID) IsNot Nothing Then
             InsertMandatoryORingIfExistForVirtualCavity(swApp, copiedStruct, copiedFootPrint)
