@@ -78,9 +78,9 @@ Partial Friend Class frmAddCounterBore
 		Catch ex As Exception
 		End Try
 
-		' This read uses meters regardless of lengthUnit. oCavityDataOld reads the same feature in
-		' lengthUnit.
-		cavityData = New CavityData(swApp, MOrificePlug.selectedFeature, Nothing, swLengthUnit_e.swMETER)
+		' This read uses lengthUnit, the unit that the counterbore is typed in and the cavity is rebuilt
+		' in, as oCavityDataOld does.
+		cavityData = New CavityData(swApp, MOrificePlug.selectedFeature, Nothing, lengthUnit)
         If cavityData.PrepareCavityForRead Then
             NumOP = 0
             ' A slot counts as used if any of its four fields is non-blank. The new operation is
