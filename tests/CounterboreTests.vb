@@ -1,15 +1,9 @@
 Public Class CounterboreTests
-    Private Shared Function OpenOn(ByVal part As Session, ByVal cavity As String) As frmAddCounterBore
-        part.SelectFeature(cavity)
-        part.Click("Add Counterbore")
-        Return part.Dialog()
-    End Function
-
     <Fact>
     Public Sub OkRebuildsARealCavityWithTheNewStepZero()
         Dim part As New Session
         Dim id As String = part.Value("Cavity1", "CavityID")
-        Dim dialog As frmAddCounterBore = OpenOn(part, "Cavity1")
+        Dim dialog As frmAddCounterBore = part.OpenCounterbore("Cavity1")
         dialog.TextDia.Text = "14"
         dialog.TextDepth.Text = "3"
         dialog.cmdOK.PerformClick()
@@ -35,13 +29,13 @@ Public Class CounterboreTests
         Assert.Equal("True", part.Value("ChangeIdentifier", "HasPulloutGroove"))
         Assert.Equal("False", part.Value("ChangeIdentifier", "HasUnderCut"))
 
-        OpenOn(part, "Cavity1").cmdCancel.PerformClick()
+        part.OpenCounterbore("Cavity1").cmdCancel.PerformClick()
     End Sub
 
     <Fact>
     Public Sub OkRebuildsAVirtualCavityThroughItsFootprint()
         Dim part As New Session
-        Dim dialog As frmAddCounterBore = OpenOn(part, "P1")
+        Dim dialog As frmAddCounterBore = part.OpenCounterbore("P1")
         dialog.TextDia.Text = "16"
         dialog.TextDepth.Text = "2"
         dialog.cmdOK.PerformClick()
@@ -59,7 +53,7 @@ Public Class CounterboreTests
     Public Sub RefusalsLeaveThePartAsItWas()
         Dim part As New Session
         Dim before As String = part.doc.ToXml()
-        Dim dialog As frmAddCounterBore = OpenOn(part, "Cavity1")
+        Dim dialog As frmAddCounterBore = part.OpenCounterbore("Cavity1")
         dialog.TextDia.Text = "1a2.5.0"
         Assert.Equal("12.50", dialog.TextDia.Text)
         Dim ok As Action = Sub() dialog.cmdOK.PerformClick()

@@ -2,23 +2,16 @@ Imports SolidWorks.Interop.swconst
 Imports VESTReadCavityData900.Extensions.classes
 
 Public Class MandatoryTests
-    Private Shared Function PasteVirtualCavity(ByVal part As Session) As List(Of String)
-        part.SelectFeature("P1")
-        part.Click("Copy Cavity")
-        part.SelectFace("Face3", {0.08, 0.04, 0.0})
-        Return part.Click("Paste Cavity")
-    End Function
-
     <Fact>
     Public Sub EachPastedVirtualCavityGetsItsOwnLibraryGrooveAndUndercuts()
         Dim part As New Session
-        Assert.Empty(PasteVirtualCavity(part))
+        Assert.Empty(part.CopyOrCutAndPaste("P1", "Copy Cavity"))
         part.SelectFace("Face1", {0.01, 0.04, 0.0})
         Assert.Empty(part.Click("Paste Cavity"))
         Dim ids As String() = {part.Value("P1_2", "CavityID"), part.Value("P1_3", "CavityID")}
         Assert.NotEqual(ids(0), ids(1))
         For Each id As String In ids
-            Dim attached = part.doc.Features.Where(Function(f) f.Values.ContainsKey("ParentCavityID") AndAlso f.Values("ParentCavityID") = id).ToList()
+            Dim attached As List(Of Feature) = part.Attached(id)
             Assert.Equal({"P1_ORG", "P1_UC_1", "P1_UC_2"}, attached.Select(Function(f) f.Name))
             Dim grooveValues = From key In {"GrooveOuterDia", "GrooveWidth", "GrooveDepth", "GrooveRadius", "DashNumber",
                     "Machine1Operation", "Machine1Tool", "Machine1Dia", "Machine1Depth", "Machine2Operation", "Machine2Tool", "Machine2Dia", "Machine2Depth"} Select attached(0).Values(key)
@@ -42,8 +35,8 @@ Public Class MandatoryTests
     Public Sub CavityWithNoLibraryEntryGetsNeitherAndNoMessage()
         Dim part As New Session
         part.Feature("P1").Values("CavityName") = "X-1"
-        Assert.Empty(PasteVirtualCavity(part))
+        Assert.Empty(part.CopyOrCutAndPaste("P1", "Copy Cavity"))
         Dim id As String = part.Value("P1_2", "CavityID")
-        Assert.DoesNotContain(part.doc.Features, Function(f) f.Values.ContainsKey("ParentCavityID") AndAlso f.Values("ParentCavityID") = id)
+        Assert.Empty(part.Attached(id))
     End Sub
 End Class

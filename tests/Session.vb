@@ -61,4 +61,23 @@ Friend Class Session
     Public Function Dialog() As frmAddCounterBore
         Return Application.OpenForms.OfType(Of frmAddCounterBore).SingleOrDefault()
     End Function
+
+    Public Function OpenCounterbore(ByVal cavity As String) As frmAddCounterBore
+        SelectFeature(cavity)
+        Click("Add Counterbore")
+        Return Dialog()
+    End Function
+
+    ' Copies or cuts the cavity and pastes it on Face3; gives back the paste's messages.
+    Public Function CopyOrCutAndPaste(ByVal cavity As String, ByVal command As String) As List(Of String)
+        SelectFeature(cavity)
+        Click(command)
+        SelectFace("Face3", {0.08, 0.04, 0.0})
+        Return Click("Paste Cavity")
+    End Function
+
+    ' The features attached to the cavity with this CavityID.
+    Public Function Attached(ByVal cavityId As String) As List(Of Feature)
+        Return doc.Features.Where(Function(f) f.Values.ContainsKey("ParentCavityID") AndAlso f.Values("ParentCavityID") = cavityId).ToList()
+    End Function
 End Class

@@ -4,9 +4,7 @@ Public Class StartTests
     <Fact>
     Public Sub AddCounterboreMenuOpensTheDialogOnTheSelectedCavity()
         Dim part As New Session
-        part.SelectFeature("Cavity1")
-        part.Click("Add Counterbore")
-        Dim dialog As frmAddCounterBore = part.Dialog()
+        Dim dialog As frmAddCounterBore = part.OpenCounterbore("Cavity1")
         Assert.Equal("Add Counterbore", dialog.Text)
         Assert.Equal("> 10", dialog.lblMaxDia.Text)
         Assert.NotNull(dialog.cmdDrillTool.BackgroundImage)

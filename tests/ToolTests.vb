@@ -2,9 +2,7 @@ Public Class ToolTests
     <Fact>
     Public Sub DrillToolButtonListsTheWiderToolsAndFillsTheDiameter()
         Dim part As New Session
-        part.SelectFeature("Cavity1")
-        part.Click("Add Counterbore")
-        Dim dialog As frmAddCounterBore = part.Dialog()
+        Dim dialog As frmAddCounterBore = part.OpenCounterbore("Cavity1")
         Dim listed As New List(Of Object)
         Session.Run(Sub() dialog.cmdDrillTool.PerformClick(),
             Sub(f)
