@@ -399,7 +399,7 @@ Partial Friend Class frmAddCounterBore
                 dOldSlotDepth = oData.Depth
 
                 ' For a sun cavity only the first added operation is checked. Otherwise each added
-                ' operation of type 2 adds the counterbore depth once. An exception stops the
+                ' counterbore operation adds the counterbore depth once. An exception stops the
                 ' remaining slots from being adjusted.
                 If cavityStruct.IsSunCavity Then
 
@@ -413,7 +413,7 @@ Partial Friend Class frmAddCounterBore
                         sunOpData = cavityStruct.GetAddedOperation(Cnt)
                         opCtr = sunOpData.StepIndex
                         opStr = sunOpData.OperationType
-                        If opStr = 2 Then
+                        If opStr = CCavityStructure.OpType.swCounterBore Then
                             dOldSlotDepth += evaluateCircleDia(TextDepth.Text)
                         End If
                         Exit For
@@ -428,7 +428,7 @@ Partial Friend Class frmAddCounterBore
                             oNewCounterBoreDepth = cavityStruct.GetAddedOperation(Cnt)
                             opCtr = oNewCounterBoreDepth.StepIndex
                             opStr = oNewCounterBoreDepth.OperationType
-                            If opStr = 2 Then
+                            If opStr = CCavityStructure.OpType.swCounterBore Then
                             dOldSlotDepth += evaluateCircleDia(TextDepth.Text)
                         End If
                     Next Cnt
@@ -455,7 +455,7 @@ Partial Friend Class frmAddCounterBore
                 If cavityStruct.IsSunCavity Then
                     dNewCounterDepth = evaluateCircleDia(cavityStruct.GetCircleDepth(cavityStruct.LSCircleNumber))
                 End If
-                If opType = 2 Then
+                If opType = CCavityStructure.OpType.swCounterBore Then
                     If cavityStruct.IsSunCavity Then
                         dOldSlotDepth += dNewCounterDepth 'set it to new depth
                     Else
