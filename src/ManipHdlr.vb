@@ -13,7 +13,7 @@ Imports VestLocalization
 Public Class ManipHdlr
     Implements SolidWorks.Interop.swpublished.SwManipulatorHandler2
 
-#Region "Pad Peremeters"
+#Region "Pad Parameters"
 
     ''' <summary>
     ''' A Boolean function with an empty body returns False, the default, to SolidWorks. The same

@@ -269,7 +269,7 @@ Partial Friend Class frmAddCounterBore
         Dim oSlotCollection As Collection
         Dim oUndercutCollection As Collection
         Dim oUnderCutSketchCollection As Collection
-        Dim oNewCounterBoreDepth As CCavityStructure.AddedOperation
+        Dim oAddedOperation As CCavityStructure.AddedOperation
         Dim dOldSlotDepth As Double
         Dim dNewCounterDepth As Double
         Dim arrFootPrintCavityStruct() As CCavityStructure
@@ -424,10 +424,10 @@ Partial Friend Class frmAddCounterBore
                         Dim opStr As String
                         n = cavityStruct.NoOfAddedOperation
                         For Cnt = 1 To n
-                            oNewCounterBoreDepth = New CCavityStructure.AddedOperation
-                            oNewCounterBoreDepth = cavityStruct.GetAddedOperation(Cnt)
-                            opCtr = oNewCounterBoreDepth.StepIndex
-                            opStr = oNewCounterBoreDepth.OperationType
+                            oAddedOperation = New CCavityStructure.AddedOperation
+                            oAddedOperation = cavityStruct.GetAddedOperation(Cnt)
+                            opCtr = oAddedOperation.StepIndex
+                            opStr = oAddedOperation.OperationType
                             If opStr = CCavityStructure.OpType.swCounterBore Then
                             dOldSlotDepth += evaluateCircleDia(TextDepth.Text)
                         End If
@@ -447,10 +447,10 @@ Partial Friend Class frmAddCounterBore
                 ' unconditionally. For a sun cavity the depth of step LSCircleNumber is added;
                 ' otherwise the depth of step opCtr + 1 is added.
                 For Cnt = 1 To n
-                    oNewCounterBoreDepth = New CCavityStructure.AddedOperation
-                    oNewCounterBoreDepth = cavityStruct.GetAddedOperation(Cnt)
-                    opCtr = oNewCounterBoreDepth.StepIndex
-                    opType = oNewCounterBoreDepth.OperationType
+                    oAddedOperation = New CCavityStructure.AddedOperation
+                    oAddedOperation = cavityStruct.GetAddedOperation(Cnt)
+                    opCtr = oAddedOperation.StepIndex
+                    opType = oAddedOperation.OperationType
                 dNewCounterDepth = 0
                 If cavityStruct.IsSunCavity Then
                     dNewCounterDepth = evaluateCircleDia(cavityStruct.GetCircleDepth(cavityStruct.LSCircleNumber))
@@ -609,7 +609,7 @@ Partial Friend Class frmAddCounterBore
 		
 	End Sub
 	
-	Private Sub From_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
+	Private Sub Form_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         ' KeyPreview lets the form see keys first. KeyDown stores the key and Shift state that
         ' KeyPress acts on here.
         If KeyPressKeyCode = Keys.Enter Then
@@ -625,7 +625,7 @@ Partial Friend Class frmAddCounterBore
         End If
 	End Sub
 
-	Private Sub From_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown        
+	Private Sub Form_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown        
         KeyPressKeyCode = e.KeyCode
 		notShift = Not e.Shift        
     End Sub

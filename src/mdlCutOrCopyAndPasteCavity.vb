@@ -198,7 +198,7 @@ Module mdlCutOrCopyAndPasteCavity
                 If oCavityStructColl(icnt).CavityID = oCavityStructColl(icnt).FootPrintID Then
                     bIsFPExists = True
                 End If
-                CheckAndInsertORingForCavityStructureVIrtual(swApp, oCavityStructColl(icnt))
+                CheckAndInsertORingForCavityStructureVirtual(swApp, oCavityStructColl(icnt))
             Next
         End If
 
@@ -206,27 +206,27 @@ Module mdlCutOrCopyAndPasteCavity
         ' member that is its own footprint.
         If Not bIsFPExists Then
             ' insert OringGroove
-            CheckAndInsertORingForCavityStructureVIrtual(swApp, oCavityStruct)
+            CheckAndInsertORingForCavityStructureVirtual(swApp, oCavityStruct)
         End If
     End Sub
 
     ' Paste Functionalities
     'The OringGroove info should be inserted when pasted by check box check otherwise not
 
-    Private Sub CheckAndInsertORingForCavityStructureVIrtual(ByRef swApp As SldWorks, ByVal oCavityStruct As CCavityStructure)
+    Private Sub CheckAndInsertORingForCavityStructureVirtual(ByRef swApp As SldWorks, ByVal oCavityStruct As CCavityStructure)
 
-        Dim oCavSturctureCollection As CCavityStructs
-        Dim oUCInfoCopyDataVar As VESTDatabaseutility900.CavityOringGrooveProperty
+        Dim oCavStructureCollection As CCavityStructs
+        Dim oORingInfoCopyDataVar As VESTDatabaseutility900.CavityOringGrooveProperty
         Dim oLibPart As CavityAddOns
         Dim lvLayVar As LayoutVariables
-        Dim bIsUCExists As Boolean
+        Dim bIsCavityInLibrary As Boolean
         Dim sPortAppName As String
         Dim index As Integer
         lvLayVar = New LayoutVariables
-        oUCInfoCopyDataVar = New CavityOringGrooveProperty
+        oORingInfoCopyDataVar = New CavityOringGrooveProperty
 
         ' from this cavity structure we have to find collection which has information regarding UleftOffset,UCrotation angle
-        ' for the ucificate that has to be inserted . 
+        ' for the O-ring groove that has to be inserted . 
         ' [LibraryCode, CavityIndex, FootprintIndex]
 
         'Changes:PR 6371. Modified footprint handling.
@@ -241,9 +241,9 @@ Module mdlCutOrCopyAndPasteCavity
             End If
         End If
 
-        bIsUCExists = FindInformationNeededForThisCavity(swApp, oCavityStruct.CavityName, oCavityStruct.LibraryName, sPortAppName, oUCInfoCopyDataVar)
+        bIsCavityInLibrary = FindInformationNeededForThisCavity(swApp, oCavityStruct.CavityName, oCavityStruct.LibraryName, sPortAppName, oORingInfoCopyDataVar)
 
-        If bIsUCExists Then
+        If bIsCavityInLibrary Then
 
             Dim oLengthUnitUse As swLengthUnit_e
             ' Any database unit other than INCH, compared without case, is treated as millimetres.
@@ -261,17 +261,17 @@ Module mdlCutOrCopyAndPasteCavity
             Dim dGrooveRadius As Double
             Dim dGrooveCboreFlag As Boolean
             Dim oCavData As CavityData
-            Dim oUCGrooveObject As OringGroove
+            Dim oORingGrooveObject As OringGroove
             'Changes: PR:7307.
             Try
-                If (oLibPart.IsOringGrooveExistForCavity(oUCInfoCopyDataVar.LibraryCode, oUCInfoCopyDataVar.CavityIndex, oUCInfoCopyDataVar.FootprintIndex)) Then
-                    oUCInfoCopyDataVar.OringIndex = oLibPart.GetOringIndexForCavity(oUCInfoCopyDataVar.LibraryCode, oUCInfoCopyDataVar.CavityIndex, oUCInfoCopyDataVar.FootprintIndex)
+                If (oLibPart.IsOringGrooveExistForCavity(oORingInfoCopyDataVar.LibraryCode, oORingInfoCopyDataVar.CavityIndex, oORingInfoCopyDataVar.FootprintIndex)) Then
+                    oORingInfoCopyDataVar.OringIndex = oLibPart.GetOringIndexForCavity(oORingInfoCopyDataVar.LibraryCode, oORingInfoCopyDataVar.CavityIndex, oORingInfoCopyDataVar.FootprintIndex)
 
                     Dim oORingInfo As New OringGrooveProperty
                     Dim dtbl As New DataTable
 
-                    oORingInfo = oLibPart.GetOringGrooveInfo(oUCInfoCopyDataVar.OringIndex)
-                    oLibPart.GetOringMachiningInfo(dtbl, oUCInfoCopyDataVar.OringIndex)
+                    oORingInfo = oLibPart.GetOringGrooveInfo(oORingInfoCopyDataVar.OringIndex)
+                    oLibPart.GetOringMachiningInfo(dtbl, oORingInfoCopyDataVar.OringIndex)
 
                     dOuterDia = MOrificePlug.evaluateCircleDia(oORingInfo.GrooveOuterDia)
                     dGrooveWdth = MOrificePlug.evaluateCircleDia(oORingInfo.GrooveWidth)
@@ -283,8 +283,8 @@ Module mdlCutOrCopyAndPasteCavity
 
                     oCavData = lvLayVar.GetCavityDataWithGUID(swApp, swApp.ActiveDoc, oCavityStruct.CavityID)
 
-                    oUCGrooveObject = New OringGroove(swApp, CType(swApp.ActiveDoc, ModelDoc2), oLengthUnitUse)
-                    oUCGrooveObject.bIsBuiltInOR = True
+                    oORingGrooveObject = New OringGroove(swApp, CType(swApp.ActiveDoc, ModelDoc2), oLengthUnitUse)
+                    oORingGrooveObject.bIsBuiltInOR = True
 
                     '----------Changes Start: PR 6371--------------------------
                     Dim strInfo As String = String.Empty
@@ -315,13 +315,13 @@ Module mdlCutOrCopyAndPasteCavity
 
                     End Try
 
-                    oUCGrooveObject.CreateOringVirtualGroove(oCavData, dGrooveRadius, dOuterDia, _
+                    oORingGrooveObject.CreateOringVirtualGroove(oCavData, dGrooveRadius, dOuterDia, _
                     dGrooveWdth, dGrooveDepth, _
                     oORingInfo.DashNumber, dGrooveCboreFlag, _
                     MOrificePlug.evaluateCircleDia(oCavityStruct.Circle0Dia), strInfo, _
                      oFeat, arrOringMachiningInfo, False, "?", Nothing, True)
 
-                    oUCGrooveObject = Nothing
+                    oORingGrooveObject = Nothing
                 End If
             Catch ex As System.Exception
                 MsgBox(resManager.GetString("TheFollowingErrorOccuredWhileInsertingTheCavityOringGroove") & vbCrLf & Err.Description, MsgBoxStyle.OkOnly, "MDTools")
@@ -418,10 +418,10 @@ Module mdlCutOrCopyAndPasteCavity
     ' Paste Mandatory Undercut
     Private Sub CheckAndInsertUnderCutForVirtualCavity(ByRef swApp As SldWorks, ByVal oCavityStruct As CCavityStructure)
 
-        Dim oCavSturctureCollection As Collection
+        Dim oCavStructureCollection As Collection
         Dim oUCInfoCopyDataVar As VESTDatabaseutility900.CavityUnderCutProperty
         Dim lvLayVar As LayoutVariables
-        Dim bIsUCExists As Boolean
+        Dim bIsCavityInLibrary As Boolean
         Dim sPortAppName As String
         Dim index As Short
 
@@ -440,9 +440,9 @@ Module mdlCutOrCopyAndPasteCavity
                 End If
             End If
         End If
-        bIsUCExists = FindInformationNeededForThisCavity(swApp, oCavityStruct.CavityName, oCavityStruct.LibraryName, sPortAppName, oUCInfoCopyDataVar)
+        bIsCavityInLibrary = FindInformationNeededForThisCavity(swApp, oCavityStruct.CavityName, oCavityStruct.LibraryName, sPortAppName, oUCInfoCopyDataVar)
 
-        If bIsUCExists Then
+        If bIsCavityInLibrary Then
             'if undercut slot no undercut should come. 
             If oUCInfoCopyDataVar.FootprintIndex = -1 Then
 
@@ -483,16 +483,16 @@ Module mdlCutOrCopyAndPasteCavity
                                 oCavData = lvLayVar.GetCavityDataWithGUID(swApp, swApp.ActiveDoc, oCavityStruct.CavityID)
 
                                 '--------Changes Start : PR 6371 ----------------------------------
-                                Dim strSriginPort As String = ""
+                                Dim strOriginPort As String = ""
                                 ' The origin port is the first port whose depth band holds the
                                 ' undercut depth. If no port matches, the origin port name stays
                                 ' empty.
                                 Dim portNo As Short = SelectUCPortNumber(oCavData, dUCDepth)
                                 If Not portNo = -1 Then
-                                    strSriginPort = oCavData.GetPortNetName(portNo)
+                                    strOriginPort = oCavData.GetPortNetName(portNo)
                                 End If
                                 Dim oNewUC As New VESTVirtualFeature900.VirtualUC(swApp, CType(swApp.ActiveDoc, ModelDoc2), oLengthUnitUse, _
-                                    oCavData, dUCDia, dUCheight, dUCOffset, dUCDepth, dUCRotation, strUCName, strUCGuid, strSriginPort, True)
+                                    oCavData, dUCDia, dUCheight, dUCOffset, dUCDepth, dUCRotation, strUCName, strUCGuid, strOriginPort, True)
                                 oNewUC.CreateUC(True)
                                 '--------Changes End : PR 6371 ----------------------------------
                                 oNewUC = Nothing
@@ -522,7 +522,7 @@ Module mdlCutOrCopyAndPasteCavity
     ''' diameter and depth. A grid with fewer than seven rows stops at the first missing row. Rows
     ''' already copied stay, and the error is swallowed.
     ''' </summary>
-    Private Sub SetMachinInfoInPart(ByVal oUnderCutData As CavityData, ByVal oDataGridView As System.Windows.Forms.DataGridView)
+    Private Sub SetMachineInfoInPart(ByVal oUnderCutData As CavityData, ByVal oDataGridView As System.Windows.Forms.DataGridView)
         Dim ireccnt As Short
         Try
 
