@@ -260,7 +260,6 @@ Partial Friend Class frmAddCounterBore
         Dim newEntity As Entity
         Dim cavityStruct As CCavityStructure
         Dim pCavities As CCavityStructs
-        Dim oCavType As String
         Dim opData As CCavityStructure.AddedOperation
         Dim oCavityDataNew As CavityData
         Dim CreateCavity As CavityByRevolution
@@ -278,7 +277,6 @@ Partial Friend Class frmAddCounterBore
         Dim sCavityId As String
         Dim bHasPulloutGroove, bHasUnderCut, bHasPulledEmboss, bHasUnPulledEmboss As Boolean
         Dim colUnderCut As Collection
-        Dim colEmboss As Collection
         Dim lstLayoutEmbossText As Collection
 
         If evaluateCircleDia(TextDia.Text) <= 0 Then
@@ -314,7 +312,6 @@ Partial Friend Class frmAddCounterBore
 
         cavityStruct = New CCavityStructure
         pCavities = New CCavityStructs
-        oCavType = cavityData.CavityID
         opData.StepIndex = 0
         opData.OperationType = CCavityStructure.OpType.swCounterBore
 
@@ -409,7 +406,6 @@ Partial Friend Class frmAddCounterBore
                     Dim sunOpData As CCavityStructure.AddedOperation
                     n = cavityStruct.NoOfAddedOperation
                     For Cnt = 1 To n
-                        sunOpData = New CCavityStructure.AddedOperation
                         sunOpData = cavityStruct.GetAddedOperation(Cnt)
                         opCtr = sunOpData.StepIndex
                         opStr = sunOpData.OperationType
@@ -424,7 +420,6 @@ Partial Friend Class frmAddCounterBore
                         Dim opStr As String
                         n = cavityStruct.NoOfAddedOperation
                         For Cnt = 1 To n
-                            oAddedOperation = New CCavityStructure.AddedOperation
                             oAddedOperation = cavityStruct.GetAddedOperation(Cnt)
                             opCtr = oAddedOperation.StepIndex
                             opStr = oAddedOperation.OperationType
@@ -447,7 +442,6 @@ Partial Friend Class frmAddCounterBore
                 ' unconditionally. For a sun cavity the depth of step LSCircleNumber is added;
                 ' otherwise the depth of step opCtr + 1 is added.
                 For Cnt = 1 To n
-                    oAddedOperation = New CCavityStructure.AddedOperation
                     oAddedOperation = cavityStruct.GetAddedOperation(Cnt)
                     opCtr = oAddedOperation.StepIndex
                     opType = oAddedOperation.OperationType
@@ -474,7 +468,6 @@ Partial Friend Class frmAddCounterBore
 
                 For nFootPrintCounter = 1 To pCavities.Count
 
-                    tempCavStruct = New CCavityStructure
                     tempCavStruct = pCavities.Item(nFootPrintCounter)
                     ' When pCavities has no items, arrFootPrintCavityStruct stays Nothing and is
                     ' passed as Nothing.
@@ -521,14 +514,11 @@ Partial Friend Class frmAddCounterBore
             CreateCavity.CopyUCAndOrings(oPrevCavityCollection, oCavityDataNew.swFeature, oUndercutCollection, oUnderCutSketchCollection, True, True)
             Dim bIsFootPrint As Boolean = oCavityDataNew.IsFootPrint
             Dim bHasPullOutSlot As Boolean = IIf(oCavityDataNew.Free6 = "1", True, False)
-            colUnderCut = New Collection
             'To add "changed radial angle"
-            Dim tempAngle As Double
 
             ' A positive AngleBeta sets bHasUnderCut, and attached undercuts set
             ' bHasPulloutGroove.
-            tempAngle = evaluateCircleDia(oCavityDataNew.AngleBeta)
-            If tempAngle > 0 Then
+            If evaluateCircleDia(oCavityDataNew.AngleBeta) > 0 Then
                 bHasUnderCut = True
             End If
 
@@ -542,7 +532,6 @@ Partial Friend Class frmAddCounterBore
 
             Dim pLayoutObj As New LayoutVariables(swApp,partDoc)
             lstLayoutEmbossText = pLayoutObj.GetEmbossTextCollection(swApp, partDoc, lengthUnit)
-            pLayoutObj = New LayoutVariables(swApp, partDoc)
 
             If Not lstLayoutEmbossText Is Nothing Then
                 If lstLayoutEmbossText.Count > 0 Then

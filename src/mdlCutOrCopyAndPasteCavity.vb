@@ -135,9 +135,7 @@ Module mdlCutOrCopyAndPasteCavity
         End If
 
         ' Free7 receives IsActiveCavity as the text "True" or "False".
-        Dim bIsvirtualCavity As String = selCavityData.IsActiveCavity.ToString()
-
-        oCavityStruct.Free7 = bIsvirtualCavity
+        oCavityStruct.Free7 = selCavityData.IsActiveCavity.ToString()
     End Sub
 
 
@@ -170,9 +168,7 @@ Module mdlCutOrCopyAndPasteCavity
 
         'Change the port diameter calculation so if port dia length is zero then it should be removed.
         If oCavityStructure.NumberofPorts > 0 Then
-            Dim dCircleDia As Double
-            dCircleDia = MOrificePlug.evaluateCircleDia(oCavityStructure.GetPortDiameter(1))
-            If dCircleDia = 0 Then
+            If MOrificePlug.evaluateCircleDia(oCavityStructure.GetPortDiameter(1)) = 0 Then
                 oCavityStructure.SetPortDiameter(1, "")
             End If
         End If
@@ -215,13 +211,11 @@ Module mdlCutOrCopyAndPasteCavity
 
     Private Sub CheckAndInsertORingForCavityStructureVirtual(ByRef swApp As SldWorks, ByVal oCavityStruct As CCavityStructure)
 
-        Dim oCavStructureCollection As CCavityStructs
         Dim oORingInfoCopyDataVar As VESTDatabaseutility900.CavityOringGrooveProperty
         Dim oLibPart As CavityAddOns
         Dim lvLayVar As LayoutVariables
         Dim bIsCavityInLibrary As Boolean
         Dim sPortAppName As String
-        Dim index As Integer
         lvLayVar = New LayoutVariables
         oORingInfoCopyDataVar = New CavityOringGrooveProperty
 
@@ -267,7 +261,7 @@ Module mdlCutOrCopyAndPasteCavity
                 If (oLibPart.IsOringGrooveExistForCavity(oORingInfoCopyDataVar.LibraryCode, oORingInfoCopyDataVar.CavityIndex, oORingInfoCopyDataVar.FootprintIndex)) Then
                     oORingInfoCopyDataVar.OringIndex = oLibPart.GetOringIndexForCavity(oORingInfoCopyDataVar.LibraryCode, oORingInfoCopyDataVar.CavityIndex, oORingInfoCopyDataVar.FootprintIndex)
 
-                    Dim oORingInfo As New OringGrooveProperty
+                    Dim oORingInfo As OringGrooveProperty
                     Dim dtbl As New DataTable
 
                     oORingInfo = oLibPart.GetOringGrooveInfo(oORingInfoCopyDataVar.OringIndex)
@@ -418,7 +412,6 @@ Module mdlCutOrCopyAndPasteCavity
     ' Paste Mandatory Undercut
     Private Sub CheckAndInsertUnderCutForVirtualCavity(ByRef swApp As SldWorks, ByVal oCavityStruct As CCavityStructure)
 
-        Dim oCavStructureCollection As Collection
         Dim oUCInfoCopyDataVar As VESTDatabaseutility900.CavityUnderCutProperty
         Dim lvLayVar As LayoutVariables
         Dim bIsCavityInLibrary As Boolean
@@ -464,7 +457,7 @@ Module mdlCutOrCopyAndPasteCavity
 
                             For index = 0 To sUCIndex.Length - 1
                                 oUCInfoCopyDataVar.UnderCutIndex = sUCIndex(index)
-                                Dim oUCInfo As New UnderCutProperty
+                                Dim oUCInfo As UnderCutProperty
 
                                 oUCInfo = oCavaddon.GetUnderCutInfo(oUCInfoCopyDataVar.UnderCutIndex)
 
